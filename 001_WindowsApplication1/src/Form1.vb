@@ -51,9 +51,9 @@ Public Class Form1
             ' Create the link
             '
             If (rmcType.Text = "RMC70") Then
-                rmc = RMCLink.CreateEthernetLink(DeviceType.RMC70E, IPAddrValue.Text)
+                rmc = RMCLink.CreateEthernetLink(DeviceType.RMC70, IPAddrValue.Text)
             Else
-                rmc = RMCLink.CreateEthernetLink(DeviceType.RMC150E, IPAddrValue.Text)
+                rmc = RMCLink.CreateEthernetLink(DeviceType.RMC150, IPAddrValue.Text)
             End If
             rmc.Connect()
             '

@@ -29,4 +29,11 @@ namespace RMCLinkCOM
         [DispId(3)]
         int CreateUSBLink([In] DeviceType DevType, [In] string DeviceId, [MarshalAs(UnmanagedType.Interface)] out RMCLink rmcLink);
     }
+
+    /// <summary>
+    /// Coclass interface of the link server; RMCLinkServerClass implements it.
+    /// </summary>
+    internal interface RMCLinkServer : IRMCLinkServer
+    {
+    }
 }

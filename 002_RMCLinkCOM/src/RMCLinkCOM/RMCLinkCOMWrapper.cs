@@ -118,6 +118,13 @@ namespace RMCLinkCOM
         dtDoNotPing = 0,
         dtPing = 1
     }
+
+    /// <summary>
+    /// Coclass interface of a link, handed out by the server's Create*Link methods.
+    /// </summary>
+    internal interface RMCLink : IRMCLink
+    {
+    }
 }
 
 namespace RMCLinkNET

@@ -136,7 +136,8 @@ namespace RMCLinkNET {
 			}
 
 			// all done with the server
-			Marshal.ReleaseComObject(rmcEthernetServer);
+			if (Marshal.IsComObject(rmcEthernetServer))
+				Marshal.ReleaseComObject(rmcEthernetServer);
 
 			// new EthernetLink
 			RMCLink l = new RMCLink();
@@ -176,7 +177,8 @@ namespace RMCLinkNET {
 			}
 
 			// all done with the server
-			Marshal.ReleaseComObject(rmcSerialServer);
+			if (Marshal.IsComObject(rmcSerialServer))
+				Marshal.ReleaseComObject(rmcSerialServer);
 
 			// new serial link
 			RMCLink l = new RMCLink();
@@ -216,7 +218,8 @@ namespace RMCLinkNET {
 			if (FAILED(hr)) {
 				hr.ThrowException();
 			}
-			Marshal.ReleaseComObject(rmcUSBServer);
+			if (Marshal.IsComObject(rmcUSBServer))
+				Marshal.ReleaseComObject(rmcUSBServer);
 
 			// new USB Link
 			RMCLink l = new RMCLink();
@@ -1073,7 +1076,8 @@ namespace RMCLinkNET {
 			// A repeated call does nothing, so Dispose may run more than once.
 			if (!this.disposed) {
 				if (rmcCOM != null) {
-					Marshal.ReleaseComObject(rmcCOM);
+					if (Marshal.IsComObject(rmcCOM))
+						Marshal.ReleaseComObject(rmcCOM);
 					// The field is cleared so nothing can use the released reference afterwards.
 					rmcCOM = null;
 				}

@@ -39,14 +39,51 @@ namespace RMCLinkCOM
 
         public int CreateSerialLink(DeviceType DevType, string PortName, out RMCLink rmcLink)
         {
-            rmcLink = null;
-            return unchecked((int)HRESULT.E_NOTIMPL);
+            rmcLink = new ControllerLink(DevType, HRESULT.RMCLINK_E_CONN_BROKEN,
+                (ControllerLink link, out Stream stream) => OpenDevice(PortName,
+                    HRESULT.RMCLINK_E_PORT_NOT_FOUND, HRESULT.RMCLINK_E_PORT_ACCESS_DENIED, out stream));
+            return 0;
         }
 
         public int CreateUSBLink(DeviceType DevType, string DeviceId, out RMCLink rmcLink)
         {
-            rmcLink = null;
-            return unchecked((int)HRESULT.E_NOTIMPL);
+            rmcLink = new ControllerLink(DevType, HRESULT.RMCLINK_E_USB_DISCONNECT,
+                (ControllerLink link, out Stream stream) => OpenDevice(FindUSBDevice(DeviceId),
+                    HRESULT.RMCLINK_E_USB_DEV_NOT_FOUND, HRESULT.RMCLINK_E_USB_IN_USE, out stream));
+            return 0;
+        }
+
+        /// <summary>
+        /// The device file whose name holds the controller's device id, in the folder named by the
+        /// setting RMCLINK_USB_DIR (default /dev/serial/by-id), or null.
+        /// </summary>
+        private static string FindUSBDevice(string deviceId)
+        {
+            string folder = Environment.GetEnvironmentVariable("RMCLINK_USB_DIR");
+            if (string.IsNullOrEmpty(folder))
+                folder = "/dev/serial/by-id";
+            if (!Directory.Exists(folder))
+                return null;
+            return Directory.GetFiles(folder).FirstOrDefault(path => Path.GetFileName(path).Contains(deviceId));
+        }
+
+        /// <summary>
+        /// Opens a serial or USB device file.
+        /// </summary>
+        private static uint OpenDevice(string path, uint notFound, uint denied, out Stream stream)
+        {
+            stream = null;
+            if (path == null || !File.Exists(path))
+                return notFound;
+            try
+            {
+                stream = new FileStream(path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1);
+            }
+            catch (Exception e) when (e is IOException || e is UnauthorizedAccessException)
+            {
+                return denied;
+            }
+            return 0;
         }
 
         private static uint OpenTcp(ControllerLink link, string hostName, out Stream stream)

@@ -15,6 +15,7 @@ namespace RMCLinkNET.Tests
     sealed class StandIn : IDisposable
     {
         readonly Process process;
+        Process socat;
 
         public StandIn(string deviceType)
         {
@@ -30,6 +31,28 @@ namespace RMCLinkNET.Tests
         }
 
         public int Port { get; }
+
+        /// <summary>
+        /// Joins a pseudo-terminal, reached through the link at path, to the stand-in.
+        /// </summary>
+        public void JoinPty(string path)
+        {
+            socat = Process.Start(new ProcessStartInfo("socat", "pty,raw,echo=0,link=" + path + " tcp:127.0.0.1:" + Port)
+            {
+                UseShellExecute = false
+            });
+            for (int wait = 0; wait < 100 && !File.Exists(path); wait++)
+                System.Threading.Thread.Sleep(50);
+        }
+
+        /// <summary>
+        /// Ends the pseudo-terminal, as a serial line or USB device that drops.
+        /// </summary>
+        public void DropPty()
+        {
+            socat.Kill();
+            socat.WaitForExit();
+        }
 
         /// <summary>
         /// Points the link at a loopback port where nothing listens.
@@ -50,6 +73,8 @@ namespace RMCLinkNET.Tests
 
         public void Dispose()
         {
+            if (socat != null && !socat.HasExited)
+                DropPty();
             if (!process.HasExited)
                 process.Kill();
             process.WaitForExit();

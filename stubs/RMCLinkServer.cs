@@ -2,7 +2,8 @@
 // has no build for this machine. It is compiled into the RMCLinkNET assembly. A link opens a
 // transport to the controller and speaks a plain line protocol of its own with the controller
 // stand-in (stubs/RMCController): each request is one line ("TYPE", "PING",
-// "READ file element count", "WRITE file element value...") and each answer is one line,
+// "READ file element count", "WRITE file element value...", "IMAGE flags", "LOAD flags value...")
+// and each answer is one line,
 // "OK value..." or "ERR reason". Registers travel as 32-bit integers; float registers carry the
 // same bits. Every failure is returned as an RMCLINK_E_* code of HRESULT.cs.
 using System;
@@ -132,6 +133,7 @@ namespace RMCLinkCOM
         private readonly Opener open;
         private Stream stream;
         private bool connected;
+        private bool connecting;
         private TaskCompletionSource<bool> cancel = new TaskCompletionSource<bool>();
 
         public ControllerLink(DeviceType devType, uint lostCode, Opener open)
@@ -157,10 +159,12 @@ namespace RMCLinkCOM
             if (connected)
                 return unchecked((int)HRESULT.RMCLINK_E_ALREADY_CONN);
             cancel = new TaskCompletionSource<bool>();
+            connecting = true;
             uint hr = open(this, out stream);
             string[] reply = null;
             if (hr == 0)
                 hr = Exchange("TYPE", out reply);
+            connecting = false;
             if (hr == 0 && "dt" + reply[0] != devType.ToString())
                 hr = HRESULT.RMCLINK_E_WRONG_CONTROLLER;
             if (hr != 0)
@@ -215,20 +219,33 @@ namespace RMCLinkCOM
             return Request(string.Format("WRITE {0} {1} {2}", File, Element, Join(values, Count)));
         }
 
+        /// <summary>
+        /// Cancels the pending connect or request by closing the transport, which disconnects.
+        /// </summary>
         public int CancelRequest()
         {
-            return NotImplemented();
+            Stream transport = stream;
+            if (!connecting && transport == null)
+                return unchecked((int)HRESULT.RMCLINK_E_DISCONNECTED);
+            connected = false;
+            cancel.TrySetResult(true);
+            if (transport != null)
+                transport.Close();
+            return 0;
         }
 
         public int ReadImage(int flags, out object data)
         {
-            data = null;
-            return NotImplemented();
+            string[] reply;
+            int hr = Request("IMAGE " + flags, out reply);
+            data = hr == 0 ? Array.ConvertAll(reply, int.Parse) : null;
+            return hr;
         }
 
         public int WriteImage(int Flags, object Data)
         {
-            return NotImplemented();
+            int[] image = (int[])Data;
+            return Request(string.Format("LOAD {0} {1}", Flags, Join(image, image.Length)));
         }
 
         public int ReadLFile_Script(int File, int Element, int Count, out object data)
@@ -360,6 +377,8 @@ namespace RMCLinkCOM
                 return 0;
             if (fields[0] == "ERR" && reply.Length > 0 && reply[0] == "BAD_ADDRESS")
                 return HRESULT.RMCLINK_E_BAD_ADDRESS;
+            if (fields[0] == "ERR" && reply.Length > 0 && reply[0] == "BAD_IMAGE")
+                return HRESULT.RMCLINK_E_BAD_IMAGE;
             return HRESULT.RMCLINK_E_BADTYPE;
         }
 

@@ -3,7 +3,7 @@
 // It holds 32-bit registers by file and element: the status file (8 + axis) and the parameter file
 // (12 + axis on an RMC70, 24 + axis on an RMC150) of each axis. Each axis' actual position (status
 // element 8, a float) moves between its travel limits (parameter elements 92 and 93) at a rate of
-// its own.
+// its own. Its image is all its registers, file by file.
 // Usage: RMCController RMC70|RMC150 [port]; the port defaults to the setting RMCLINK_PORT, else
 // 5050, and 0 picks a free one. It prints the port once it is listening.
 using System;
@@ -103,6 +103,23 @@ class Program
                         int element = int.Parse(request[2]);
                         for (int i = 3; i < request.Length; i++)
                             file[element + i - 3] = int.Parse(request[i]);
+                        return "OK";
+                    }
+                case "IMAGE":
+                    return "OK " + string.Join(" ", files.Values.SelectMany(file => file));
+                case "LOAD":
+                    {
+                        // The flags (request[1]) change nothing here.
+                        int[] image = new int[request.Length - 2];
+                        bool wellFormed = image.Length == files.Count * ElementsPerFile;
+                        for (int i = 0; wellFormed && i < image.Length; i++)
+                            wellFormed = int.TryParse(request[i + 2], out image[i]);
+                        if (!wellFormed)
+                            return "ERR BAD_IMAGE";
+                        int index = 0;
+                        foreach (int[] file in files.Values)
+                            for (int element = 0; element < file.Length; element++)
+                                file[element] = image[index++];
                         return "OK";
                     }
             }

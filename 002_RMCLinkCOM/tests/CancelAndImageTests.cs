@@ -1,0 +1,88 @@
+using System;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Runtime.InteropServices;
+using System.Threading.Tasks;
+using Xunit;
+
+namespace RMCLinkNET.Tests
+{
+    public class CancelAndImageTests
+    {
+        [Fact]
+        public async Task CancelEndsAPendingReadFromAnotherThread()
+        {
+            // A controller that answers the link's type question and then stays silent.
+            TcpListener silent = new TcpListener(IPAddress.Loopback, 0);
+            silent.Start();
+            Environment.SetEnvironmentVariable("RMCLINK_PORT", ((IPEndPoint)silent.LocalEndpoint).Port.ToString());
+            Task<TcpClient> answering = Task.Run(() =>
+            {
+                TcpClient client = silent.AcceptTcpClient();
+                new StreamReader(client.GetStream()).ReadLine();
+                new StreamWriter(client.GetStream()) { AutoFlush = true }.Write("OK RMC70\n");
+                return client;
+            });
+            try
+            {
+                using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
+                {
+                    link.Connect();
+                    Task<Exception> read = Task.Run(() => Record.Exception(() => link.ReadLFile(8, 8, new int[1], 0, 1)));
+                    await Task.Delay(300);
+                    Assert.False(read.IsCompleted);
+                    link.CancelRequest();
+                    Assert.IsType<CancelledException>(await read);
+                    Assert.False(link.IsConnected(PingType.DoNotPing));
+                    Assert.Throws<COMException>(() => link.CancelRequest());
+                }
+            }
+            finally
+            {
+                (await answering).Close();
+                silent.Stop();
+            }
+        }
+
+        [Fact]
+        public void ImageFilesSaveAndRestoreTheRegisters()
+        {
+            string file = Path.GetTempFileName();
+            using (new StandIn("RMC70"))
+            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
+            {
+                link.Connect();
+                link.ReadImageToFile(0, file);
+                Assert.Equal(link.ReadImage(0).Length * 4, new FileInfo(file).Length);
+
+                link.WriteFFile(12, 92, new[] { 55f }, 0, 1);
+                link.WriteImageFromFile(0, file);
+                float[] limit = new float[1];
+                link.ReadFFile(12, 92, limit, 0, 1);
+                Assert.Equal(100f, limit[0]);
+            }
+            File.Delete(file);
+        }
+
+        [Fact]
+        public void MalformedImagesAreRefused()
+        {
+            string file = Path.GetTempFileName();
+            using (new StandIn("RMC150"))
+            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC150, "127.0.0.1"))
+            {
+                link.Connect();
+                Assert.Throws<InvalidOperationException>(() => link.WriteImageFromFile(0, file));
+                File.WriteAllBytes(file, new byte[6]);
+                Assert.Throws<InvalidOperationException>(() => link.WriteImageFromFile(0, file));
+
+                var wrongLength = Assert.Throws<InvalidOperationException>(() => link.WriteImage(0, new int[3]));
+                Assert.Equal("Image format is invalid.", wrongLength.Message);
+                Assert.Throws<ArgumentNullException>(() => link.WriteImage(0, null));
+                Assert.Throws<ArgumentOutOfRangeException>(() => link.ReadImageToFile(0, ""));
+            }
+            File.Delete(file);
+        }
+    }
+}

@@ -10,38 +10,63 @@ namespace RMCLinkNET.Tests
 {
     public class CancelAndImageTests
     {
+        /// <summary>
+        /// A controller that answers the link's type question and then stays silent.
+        /// </summary>
+        sealed class SilentController : IDisposable
+        {
+            readonly TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
+            readonly Task<TcpClient> answering;
+
+            public SilentController()
+            {
+                listener.Start();
+                Environment.SetEnvironmentVariable("RMCLINK_PORT", ((IPEndPoint)listener.LocalEndpoint).Port.ToString());
+                answering = Task.Run(() =>
+                {
+                    TcpClient client = listener.AcceptTcpClient();
+                    new StreamReader(client.GetStream()).ReadLine();
+                    new StreamWriter(client.GetStream()) { AutoFlush = true }.Write("OK RMC70\n");
+                    return client;
+                });
+            }
+
+            public void Dispose()
+            {
+                if (answering.Status == TaskStatus.RanToCompletion)
+                    answering.Result.Close();
+                listener.Stop();
+            }
+        }
+
         [Fact]
         public async Task CancelEndsAPendingReadFromAnotherThread()
         {
-            // A controller that answers the link's type question and then stays silent.
-            TcpListener silent = new TcpListener(IPAddress.Loopback, 0);
-            silent.Start();
-            Environment.SetEnvironmentVariable("RMCLINK_PORT", ((IPEndPoint)silent.LocalEndpoint).Port.ToString());
-            Task<TcpClient> answering = Task.Run(() =>
+            using (new SilentController())
+            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
             {
-                TcpClient client = silent.AcceptTcpClient();
-                new StreamReader(client.GetStream()).ReadLine();
-                new StreamWriter(client.GetStream()) { AutoFlush = true }.Write("OK RMC70\n");
-                return client;
-            });
-            try
-            {
-                using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
-                {
-                    link.Connect();
-                    Task<Exception> read = Task.Run(() => Record.Exception(() => link.ReadLFile(8, 8, new int[1], 0, 1)));
-                    await Task.Delay(300);
-                    Assert.False(read.IsCompleted);
-                    link.CancelRequest();
-                    Assert.IsType<CancelledException>(await read);
-                    Assert.False(link.IsConnected(PingType.DoNotPing));
-                    Assert.Throws<COMException>(() => link.CancelRequest());
-                }
+                link.Connect();
+                Task<Exception> read = Task.Run(() => Record.Exception(() => link.ReadLFile(8, 8, new int[1], 0, 1)));
+                await Task.Delay(300);
+                Assert.False(read.IsCompleted);
+                link.CancelRequest();
+                Assert.IsType<CancelledException>(await read);
+                Assert.False(link.IsConnected(PingType.DoNotPing));
+                Assert.Throws<COMException>(() => link.CancelRequest());
             }
-            finally
+        }
+
+        [Fact]
+        public void AnUnansweredReadTimesOutAndTheLinkStaysConnected()
+        {
+            using (new SilentController())
+            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
             {
-                (await answering).Close();
-                silent.Stop();
+                link.Connect();
+                var unanswered = Assert.Throws<ReadWriteFailedException>(() => link.ReadFFile(8, 8, new float[1], 0, 1));
+                Assert.Contains("timeout", unanswered.Message);
+                Assert.True(link.IsConnected(PingType.DoNotPing));
+                link.Disconnect();
             }
         }
 

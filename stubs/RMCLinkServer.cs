@@ -3,9 +3,9 @@
 // transport to the controller and speaks a plain line protocol of its own with the controller
 // stand-in (stubs/RMCController): each request is one line ("TYPE", "PING",
 // "READ file element count", "WRITE file element value...", "IMAGE flags", "LOAD flags value...")
-// and each answer is one line,
-// "OK value..." or "ERR reason". Registers travel as 32-bit integers; float registers carry the
-// same bits. Every failure is returned as an RMCLINK_E_* code of HRESULT.cs.
+// and each answer is one line, "OK value..." or "ERR reason". Registers travel as 32-bit integers;
+// float registers carry the same bits. Every failure is returned as an RMCLINK_E_* code of
+// HRESULT.cs, and members that RMCLink.cs never calls return E_NOTIMPL.
 using System;
 using System.IO;
 using System.Linq;
@@ -375,9 +375,10 @@ namespace RMCLinkCOM
             Array.Copy(fields, 1, reply, 0, reply.Length);
             if (fields[0] == "OK")
                 return 0;
-            if (fields[0] == "ERR" && reply.Length > 0 && reply[0] == "BAD_ADDRESS")
+            string reason = string.Join(" ", reply);
+            if (reason == "BAD_ADDRESS")
                 return HRESULT.RMCLINK_E_BAD_ADDRESS;
-            if (fields[0] == "ERR" && reply.Length > 0 && reply[0] == "BAD_IMAGE")
+            if (reason == "BAD_IMAGE")
                 return HRESULT.RMCLINK_E_BAD_IMAGE;
             return HRESULT.RMCLINK_E_BADTYPE;
         }

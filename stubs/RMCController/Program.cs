@@ -33,14 +33,14 @@ class Program
             Environment.Exit(2);
         }
         axes = deviceType == "RMC70" ? 4 : 16;
-        files[56] = new int[ElementsPerFile]; // current values of the variables
         parameterBase = deviceType == "RMC70" ? 12 : 24;
+        files[56] = new int[ElementsPerFile]; // current values of the variables
         for (int axis = 0; axis < axes; axis++)
         {
             files[8 + axis] = new int[ElementsPerFile];
             int[] parameters = files[parameterBase + axis] = new int[ElementsPerFile];
-            parameters[92] = BitConverter.ToInt32(BitConverter.GetBytes(100f + 20 * axis), 0);
-            parameters[93] = BitConverter.ToInt32(BitConverter.GetBytes(-20f - 10 * axis), 0);
+            parameters[92] = Bits(100f + 20 * axis);
+            parameters[93] = Bits(-20f - 10 * axis);
         }
 
         string setting = Environment.GetEnvironmentVariable("RMCLINK_PORT");
@@ -154,11 +154,21 @@ class Program
         for (int axis = 0; axis < axes; axis++)
         {
             int[] parameters = files[parameterBase + axis];
-            float positive = BitConverter.ToSingle(BitConverter.GetBytes(parameters[92]), 0);
-            float negative = BitConverter.ToSingle(BitConverter.GetBytes(parameters[93]), 0);
+            float positive = Float(parameters[92]);
+            float negative = Float(parameters[93]);
             double swing = Math.Sin(2 * Math.PI * (axis + 1) * seconds / 8 + axis);
             float position = (float)((positive + negative) / 2 + (positive - negative) / 2 * swing);
-            files[8 + axis][8] = BitConverter.ToInt32(BitConverter.GetBytes(position), 0);
+            files[8 + axis][8] = Bits(position);
         }
+    }
+
+    static int Bits(float value)
+    {
+        return BitConverter.ToInt32(BitConverter.GetBytes(value), 0);
+    }
+
+    static float Float(int bits)
+    {
+        return BitConverter.ToSingle(BitConverter.GetBytes(bits), 0);
     }
 }

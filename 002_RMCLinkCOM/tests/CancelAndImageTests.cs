@@ -21,7 +21,7 @@ namespace RMCLinkNET.Tests
             public SilentController()
             {
                 listener.Start();
-                Environment.SetEnvironmentVariable("RMCLINK_PORT", ((IPEndPoint)listener.LocalEndpoint).Port.ToString());
+                StandIn.UsePort(((IPEndPoint)listener.LocalEndpoint).Port);
                 answering = Task.Run(() =>
                 {
                     TcpClient client = listener.AcceptTcpClient();
@@ -43,9 +43,8 @@ namespace RMCLinkNET.Tests
         public async Task CancelEndsAPendingReadFromAnotherThread()
         {
             using (new SilentController())
-            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
-                link.Connect();
                 Task<Exception> read = Task.Run(() => Record.Exception(() => link.ReadLFile(8, 8, new int[1], 0, 1)));
                 await Task.Delay(300);
                 Assert.False(read.IsCompleted);
@@ -60,9 +59,8 @@ namespace RMCLinkNET.Tests
         public void AnUnansweredReadTimesOutAndTheLinkStaysConnected()
         {
             using (new SilentController())
-            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
-                link.Connect();
                 var unanswered = Assert.Throws<ReadWriteFailedException>(() => link.ReadFFile(8, 8, new float[1], 0, 1));
                 Assert.Contains("timeout", unanswered.Message);
                 Assert.True(link.IsConnected(PingType.DoNotPing));
@@ -75,9 +73,8 @@ namespace RMCLinkNET.Tests
         {
             string file = Path.GetTempFileName();
             using (new StandIn("RMC70"))
-            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC70, "127.0.0.1"))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
-                link.Connect();
                 link.ReadImageToFile(0, file);
                 Assert.Equal(link.ReadImage(0).Length * 4, new FileInfo(file).Length);
 
@@ -95,9 +92,8 @@ namespace RMCLinkNET.Tests
         {
             string file = Path.GetTempFileName();
             using (new StandIn("RMC150"))
-            using (RMCLink link = RMCLink.CreateEthernetLink(DeviceType.RMC150, "127.0.0.1"))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC150))
             {
-                link.Connect();
                 Assert.Throws<InvalidOperationException>(() => link.WriteImageFromFile(0, file));
                 File.WriteAllBytes(file, new byte[6]);
                 Assert.Throws<InvalidOperationException>(() => link.WriteImageFromFile(0, file));

@@ -5,18 +5,11 @@ namespace RMCLinkNET.Tests
 {
     public class EthernetLinkTests
     {
-        static RMCLink Connected(DeviceType devType)
-        {
-            RMCLink link = RMCLink.CreateEthernetLink(devType, "127.0.0.1");
-            link.Connect();
-            return link;
-        }
-
         [Fact]
         public void ConnectsChecksAndDisconnects()
         {
             using (new StandIn("RMC150"))
-            using (RMCLink link = Connected(DeviceType.RMC150))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC150))
             {
                 Assert.True(link.IsConnected(PingType.Ping));
                 link.Disconnect();
@@ -28,7 +21,7 @@ namespace RMCLinkNET.Tests
         public void ReadsTheTravelLimitsAndAMovingPosition()
         {
             using (new StandIn("RMC150"))
-            using (RMCLink link = Connected(DeviceType.RMC150))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC150))
             {
                 float[] limits = new float[3];
                 link.ReadFFile((int)FileNumber150.fn150ParameterAxis15, 92, limits, 1, 2);
@@ -47,7 +40,7 @@ namespace RMCLinkNET.Tests
         public void WritesWholeArraysAndSubRanges()
         {
             using (new StandIn("RMC70"))
-            using (RMCLink link = Connected(DeviceType.RMC70))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
                 int file = (int)FileNumber70.fn70ParameterAxis3;
                 link.WriteLFile(file, 10, new[] { 0xF0, 5, -1 }, 0, 3);
@@ -75,7 +68,7 @@ namespace RMCLinkNET.Tests
         public void ReadsBitsAndBitFields()
         {
             using (new StandIn("RMC70"))
-            using (RMCLink link = Connected(DeviceType.RMC70))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
                 link.WriteLFile(8, 0, new[] { 0xF0, -8 }, 0, 2);
                 Assert.True(link.ReadBit(8, 0, 4));
@@ -121,7 +114,7 @@ namespace RMCLinkNET.Tests
         public void ConnectAndDisconnectTwiceAreInvalid()
         {
             using (new StandIn("RMC70"))
-            using (RMCLink link = Connected(DeviceType.RMC70))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
                 Assert.Throws<InvalidOperationException>(() => link.Connect());
                 link.Disconnect();
@@ -137,7 +130,7 @@ namespace RMCLinkNET.Tests
         public void ReadWriteFailuresOfTheController()
         {
             using (StandIn controller = new StandIn("RMC70"))
-            using (RMCLink link = Connected(DeviceType.RMC70))
+            using (RMCLink link = StandIn.Connected(DeviceType.RMC70))
             {
                 // The RMC70 has 4 axes, so file 16 holds no axis parameters.
                 var missing = Assert.Throws<ReadWriteFailedException>(() => link.ReadFFile(16, 92, new float[2], 0, 2));
@@ -184,7 +177,7 @@ namespace RMCLinkNET.Tests
         {
             using (new StandIn("RMC70"))
             {
-                RMCLink link = Connected(DeviceType.RMC70);
+                RMCLink link = StandIn.Connected(DeviceType.RMC70);
                 link.Dispose();
                 link.Dispose();
                 Assert.Throws<ObjectDisposedException>(() => link.Connect());

@@ -66,7 +66,17 @@ namespace RMCLinkNET.Tests
             UsePort(port);
         }
 
-        static void UsePort(int port)
+        /// <summary>
+        /// An Ethernet link to 127.0.0.1, connected.
+        /// </summary>
+        public static RMCLink Connected(DeviceType devType)
+        {
+            RMCLink link = RMCLink.CreateEthernetLink(devType, "127.0.0.1");
+            link.Connect();
+            return link;
+        }
+
+        public static void UsePort(int port)
         {
             Environment.SetEnvironmentVariable("RMCLINK_PORT", port.ToString());
         }

@@ -1,10 +1,11 @@
-// Stand-in for an RMC70 or RMC150 motion controller, a device that cannot be had here. It listens
+// Stand-in for an RMC70, RMC100 or RMC150 motion controller, a device that cannot be had here. It listens
 // on 127.0.0.1 and answers the line protocol of the link server stand-in (stubs/RMCLinkServer.cs).
 // It holds 32-bit registers by file and element: the variables (file 56), and the status file
-// (8 + axis) and the parameter file (12 + axis on an RMC70, 24 + axis on an RMC150) of each axis.
+// (8 + axis, 0 + axis on an RMC100) and the parameter file (12 + axis on an RMC70, 16 + axis on an
+// RMC100, 24 + axis on an RMC150) of each axis.
 // Each axis' actual position (status element 8, a float) moves between its travel limits
 // (parameter elements 92 and 93) at a rate of its own. Its image is all its registers, file by file.
-// Usage: RMCController RMC70|RMC150 [port]; the port defaults to the setting RMCLINK_PORT, else
+// Usage: RMCController RMC70|RMC100|RMC150 [port]; the port defaults to the setting RMCLINK_PORT, else
 // 5050, and 0 picks a free one. It prints the port once it is listening.
 using System;
 using System.Collections.Generic;
@@ -22,22 +23,24 @@ class Program
     static readonly Stopwatch clock = Stopwatch.StartNew();
     static string deviceType;
     static int axes;
+    static int statusBase;
     static int parameterBase;
 
     static void Main(string[] args)
     {
         deviceType = args.Length > 0 ? args[0] : "";
-        if (deviceType != "RMC70" && deviceType != "RMC150")
+        if (deviceType != "RMC70" && deviceType != "RMC100" && deviceType != "RMC150")
         {
-            Console.Error.WriteLine("Usage: RMCController RMC70|RMC150 [port]");
+            Console.Error.WriteLine("Usage: RMCController RMC70|RMC100|RMC150 [port]");
             Environment.Exit(2);
         }
-        axes = deviceType == "RMC70" ? 4 : 16;
-        parameterBase = deviceType == "RMC70" ? 12 : 24;
+        axes = deviceType == "RMC70" ? 4 : deviceType == "RMC100" ? 8 : 16;
+        statusBase = deviceType == "RMC100" ? 0 : 8;
+        parameterBase = deviceType == "RMC70" ? 12 : deviceType == "RMC100" ? 16 : 24;
         files[56] = new int[ElementsPerFile]; // current values of the variables
         for (int axis = 0; axis < axes; axis++)
         {
-            files[8 + axis] = new int[ElementsPerFile];
+            files[statusBase + axis] = new int[ElementsPerFile];
             int[] parameters = files[parameterBase + axis] = new int[ElementsPerFile];
             parameters[92] = Bits(100f + 20 * axis);
             parameters[93] = Bits(-20f - 10 * axis);
@@ -158,7 +161,7 @@ class Program
             float negative = Float(parameters[93]);
             double swing = Math.Sin(2 * Math.PI * (axis + 1) * seconds / 8 + axis);
             float position = (float)((positive + negative) / 2 + (positive - negative) / 2 * swing);
-            files[8 + axis][8] = Bits(position);
+            files[statusBase + axis][8] = Bits(position);
         }
     }
 

@@ -1,12 +1,12 @@
-// Stand-in for an RMC70, RMC100 or RMC150 motion controller, a device that cannot be had here. It listens
-// on 127.0.0.1 and answers the line protocol of the link server stand-in (stubs/RMCLinkServer.cs).
+// Stand-in for an RMC70, RMC100 or RMC150 motion controller, a device that cannot be had here. It
+// listens on 127.0.0.1 and answers the line protocol of the link server stand-in (stubs/RMCLinkServer.cs).
 // It holds 32-bit registers by file and element: the variables (file 56), and the status file
 // (8 + axis, 0 + axis on an RMC100) and the parameter file (12 + axis on an RMC70, 16 + axis on an
 // RMC100, 24 + axis on an RMC150) of each axis.
 // Each axis' actual position (status element 8, a float) moves between its travel limits
 // (parameter elements 92 and 93) at a rate of its own. Its image is all its registers, file by file.
-// Usage: RMCController RMC70|RMC100|RMC150 [port]; the port defaults to the setting RMCLINK_PORT, else
-// 5050, and 0 picks a free one. It prints the port once it is listening.
+// Usage: RMCController RMC70|RMC100|RMC150 [port]; the port defaults to the setting RMCLINK_PORT,
+// else 5050, and 0 picks a free one. It prints the port once it is listening.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;

@@ -71,6 +71,8 @@ Public Class Form1
             ' Read travel limits
             '
             ReadTravLimits()
+            ' A failed read has already disconnected and said so; the plot is not started.
+            If Not rmc.IsConnected(PingType.DoNotPing) Then Exit Sub
             '
             ' Fit the controls onto the form
             '
@@ -108,7 +110,9 @@ Public Class Form1
         axisSelX.Enabled = True
         axisSelY.Enabled = True
 
-        xyPlotBox.CreateGraphics.Clear(Color.White)
+        Dim plotGraph As Graphics = xyPlotBox.CreateGraphics()
+        plotGraph.Clear(Color.White)
+        plotGraph.Dispose()
 
         Timer1.Stop()
     End Sub
@@ -223,6 +227,7 @@ Public Class Form1
             ' pixel box give yScale 2, and Y 25 lands at pixel 150.
             graph.DrawLine(linePen, (p1X - xNegLim) * xScale, (p1Y - yNegLim) * (-yScale) + xyPlotBox.Height, _
                            (p2X - xNegLim) * xScale, (p2Y - yNegLim) * (-yScale) + xyPlotBox.Height)
+            linePen.Dispose()
         Next
         '
         ' Draw the current point
@@ -241,6 +246,7 @@ Public Class Form1
         runningGraph.SmoothingMode = SmoothingMode.None
         runningGraph.DrawImageUnscaled(buffBitmap, 0, 0, xyPlotBox.Size.Width, xyPlotBox.Size.Height)
         runningGraph.Dispose()
+        buffBitmap.Dispose()
     End Sub
 
     Private Sub TrailLenBar_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrailLenBar.Scroll

@@ -93,6 +93,15 @@ Public Class Form1Tests
                     Assert.InRange(ys(i), -30.0F, 120.0F)
                 Next
                 Assert.NotEqual(xs(1), xs(3))
+                ' Each frame's bitmap is released, so ticks on a large plot do not pile up memory.
+                form.xyPlotBox.Size = New Size(2000, 2000)
+                Dim proc = Process.GetCurrentProcess()
+                Dim before = proc.WorkingSet64
+                For tick = 1 To 20
+                    Raise(form, "Timer1_Tick")
+                Next
+                proc.Refresh()
+                Assert.InRange(proc.WorkingSet64 - before, Long.MinValue, 300L * 1024 * 1024)
             End Using
         End Using
     End Sub

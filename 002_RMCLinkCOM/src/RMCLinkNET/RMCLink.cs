@@ -129,15 +129,16 @@ namespace RMCLinkNET {
 			// The COM return value becomes an HRESULT so FAILED and ThrowException can test it.
 			// rmcLink is used only when the call succeeded.
 			HRESULT hr = (HRESULT)rmcEthernetServer.CreateEthernetLink((RMCLinkCOM.DeviceType)devType, hostName, out rmcLink);
+
+			// all done with the server, whether or not the create succeeded
+			if (Marshal.IsComObject(rmcEthernetServer))
+				Marshal.ReleaseComObject(rmcEthernetServer);
+
 			if(FAILED(hr)) {
 				// ThrowException always throws for a failure code, so no wrapper is built for a
 				// failed create.
 				hr.ThrowException();
 			}
-
-			// all done with the server
-			if (Marshal.IsComObject(rmcEthernetServer))
-				Marshal.ReleaseComObject(rmcEthernetServer);
 
 			// new EthernetLink
 			RMCLink l = new RMCLink();
@@ -172,13 +173,14 @@ namespace RMCLinkNET {
 			RMCLinkCOM.RMCLink rmcLink;
 			// As with the Ethernet link, rmcLink is valid only when this call succeeds.
 			HRESULT hr = (HRESULT)rmcSerialServer.CreateSerialLink((RMCLinkCOM.DeviceType)devType, portName, out rmcLink);
+
+			// all done with the server, whether or not the create succeeded
+			if (Marshal.IsComObject(rmcSerialServer))
+				Marshal.ReleaseComObject(rmcSerialServer);
+
 			if(FAILED(hr)) {
 				hr.ThrowException();
 			}
-
-			// all done with the server
-			if (Marshal.IsComObject(rmcSerialServer))
-				Marshal.ReleaseComObject(rmcSerialServer);
 
 			// new serial link
 			RMCLink l = new RMCLink();
@@ -215,11 +217,11 @@ namespace RMCLinkNET {
 			// get a USB link from the server
 			RMCLinkCOM.RMCLink rmcLink;
 			HRESULT hr = (HRESULT)rmcUSBServer.CreateUSBLink((RMCLinkCOM.DeviceType)devType, deviceId, out rmcLink);
+			if (Marshal.IsComObject(rmcUSBServer))
+				Marshal.ReleaseComObject(rmcUSBServer);
 			if (FAILED(hr)) {
 				hr.ThrowException();
 			}
-			if (Marshal.IsComObject(rmcUSBServer))
-				Marshal.ReleaseComObject(rmcUSBServer);
 
 			// new USB Link
 			RMCLink l = new RMCLink();
@@ -984,10 +986,10 @@ namespace RMCLinkNET {
 					throw new ReadWriteFailedException("The read or write request failed because an attempt to send the request to the remote device could not be completed.");
 
 				case HRESULT.RMCLINK_E_READONLY:
-					throw new System.ArgumentException("element", "One or more of the registers being written to are read only.");
+					throw new System.ArgumentException("One or more of the registers being written to are read only.", "element");
 
 				case HRESULT.RMCLINK_E_PRIVATE_RANGE:
-					throw new System.ArgumentOutOfRangeException("The element accessed is in a private range and cannot be read from or written to.");
+					throw new System.ArgumentOutOfRangeException("element", "The element accessed is in a private range and cannot be read from or written to.");
 
 				case HRESULT.RMCLINK_E_BAD_ADDRESS:
 					throw new ReadWriteFailedException("The read or write request failed because one or more registers in the specified address range do not exist on the remote device.");

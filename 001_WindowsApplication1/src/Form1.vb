@@ -153,18 +153,18 @@ Public Class Form1
     Private Sub ReadTravLimits()
         Try
             ' Need to offset to the proper axis
-            Dim axisSel
+            Dim paramFile
             Dim TrvLimX(1) As Single
             Dim TrvLimY(1) As Single
 
             If (rmcType.Text = "RMC70") Then
-                axisSel = 12
+                paramFile = FileNumber70.fn70ParameterAxis0
             Else
-                axisSel = 24
+                paramFile = FileNumber150.fn150ParameterAxis0
             End If
 
-            rmc.ReadFFile(axisSel + axisSelX.Value, 92, TrvLimX, 0, 2)
-            rmc.ReadFFile(axisSel + axisSelY.Value, 92, TrvLimY, 0, 2)
+            rmc.ReadFFile(paramFile + axisSelX.Value, 92, TrvLimX, 0, 2)
+            rmc.ReadFFile(paramFile + axisSelY.Value, 92, TrvLimY, 0, 2)
 
             posLimXValue.Text = String.Format("{0:F1}", TrvLimX(0))
             negLimXValue.Text = String.Format("{0:F1}", TrvLimX(1))
@@ -259,27 +259,27 @@ Public Class Form1
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        Dim noPlugXWidth As Double = ClientSize.Width - 185
-        Dim noPlugYHeight As Double = ClientSize.Height - 40
+        Dim freeWidth As Double = ClientSize.Width - 185
+        Dim freeHeight As Double = ClientSize.Height - 40
         ' Until the limits have been read the plot simply fills the free area.
         If (xPosLim <> Nothing) Then
-            Dim formRatio As Double = noPlugYHeight / noPlugXWidth
+            Dim formRatio As Double = freeHeight / freeWidth
             Dim xLimRange As Double = xPosLim - xNegLim
             Dim yLimRange As Double = yPosLim - yNegLim
-            Dim xyLimRation As Double = yLimRange / xLimRange
+            Dim xyLimRatio As Double = yLimRange / xLimRange
             ' Keeps the plot's shape in proportion to the two travel ranges so both axes use the
             ' same pixels per unit. Example: ranges 200 by 100 in the default 305 by 279 free area
             ' give a 305 by 152 plot.
-            If xyLimRation <= formRatio Then
-                xyPlotBox.Width = noPlugXWidth
-                xyPlotBox.Height = xyLimRation * xyPlotBox.Width
+            If xyLimRatio <= formRatio Then
+                xyPlotBox.Width = freeWidth
+                xyPlotBox.Height = xyLimRatio * xyPlotBox.Width
             Else
-                xyPlotBox.Height = noPlugYHeight
-                xyPlotBox.Width = xyPlotBox.Height / xyLimRation
+                xyPlotBox.Height = freeHeight
+                xyPlotBox.Width = xyPlotBox.Height / xyLimRatio
             End If
         Else
-            xyPlotBox.Width = noPlugXWidth
-            xyPlotBox.Height = noPlugYHeight
+            xyPlotBox.Width = freeWidth
+            xyPlotBox.Height = freeHeight
         End If
 
         negLimXValue.Location = New System.Drawing.Point(xyPlotBox.Location.X - 10, xyPlotBox.Location.Y + xyPlotBox.Height + 3)

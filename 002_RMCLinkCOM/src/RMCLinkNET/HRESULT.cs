@@ -395,7 +395,7 @@ namespace RMCLinkNET {
 		public static implicit operator HRESULT(uint hr) {
 			// The local counts as definitely assigned once its single field is set.
 			HRESULT hrv;
-			hrv.value = (uint)hr;
+			hrv.value = hr;
 			return hrv;
 		} 
 

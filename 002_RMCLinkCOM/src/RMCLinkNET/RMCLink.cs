@@ -128,7 +128,7 @@ namespace RMCLinkNET {
 			RMCLinkCOM.RMCLink rmcLink;
 			// The COM return value becomes an HRESULT so FAILED and ThrowException can test it.
 			// rmcLink is used only when the call succeeded.
-			HRESULT hr = (HRESULT)rmcEthernetServer.CreateEthernetLink((RMCLinkCOM.DeviceType)devType, hostName, out rmcLink);
+			HRESULT hr = rmcEthernetServer.CreateEthernetLink((RMCLinkCOM.DeviceType)devType, hostName, out rmcLink);
 
 			// all done with the server, whether or not the create succeeded
 			if (Marshal.IsComObject(rmcEthernetServer))
@@ -172,7 +172,7 @@ namespace RMCLinkNET {
 			// get an serial link from the server
 			RMCLinkCOM.RMCLink rmcLink;
 			// As with the Ethernet link, rmcLink is valid only when this call succeeds.
-			HRESULT hr = (HRESULT)rmcSerialServer.CreateSerialLink((RMCLinkCOM.DeviceType)devType, portName, out rmcLink);
+			HRESULT hr = rmcSerialServer.CreateSerialLink((RMCLinkCOM.DeviceType)devType, portName, out rmcLink);
 
 			// all done with the server, whether or not the create succeeded
 			if (Marshal.IsComObject(rmcSerialServer))
@@ -216,7 +216,7 @@ namespace RMCLinkNET {
 
 			// get a USB link from the server
 			RMCLinkCOM.RMCLink rmcLink;
-			HRESULT hr = (HRESULT)rmcUSBServer.CreateUSBLink((RMCLinkCOM.DeviceType)devType, deviceId, out rmcLink);
+			HRESULT hr = rmcUSBServer.CreateUSBLink((RMCLinkCOM.DeviceType)devType, deviceId, out rmcLink);
 			if (Marshal.IsComObject(rmcUSBServer))
 				Marshal.ReleaseComObject(rmcUSBServer);
 			if (FAILED(hr)) {
@@ -242,7 +242,7 @@ namespace RMCLinkNET {
 			if (disposed)
 				throw new ObjectDisposedException("RMCLink");
 
-			HRESULT hr = (HRESULT)rmcCOM.Connect();
+			HRESULT hr = rmcCOM.Connect();
 			// HandleConnectFailure always throws, so a failed Connect never returns normally.
 			if (FAILED(hr))
 				HandleConnectFailure(hr);
@@ -257,7 +257,7 @@ namespace RMCLinkNET {
 			if (disposed)
 				throw new ObjectDisposedException("RMCLink");
 
-			HRESULT hr = (HRESULT)rmcCOM.Disconnect();
+			HRESULT hr = rmcCOM.Disconnect();
 			if (FAILED(hr)) {
 				// Only the already-disconnected code gets its own exception. Any other failure
 				// goes through Marshal, and the RMCLink codes then arrive as COMException.
@@ -284,7 +284,7 @@ namespace RMCLinkNET {
 			bool connected;
 			// connected is read only after a successful call. On failure the exception is thrown
 			// before it is used.
-			HRESULT hr = (HRESULT)rmcCOM.IsConnected((RMCLinkCOM.PingType)ping, out connected);
+			HRESULT hr = rmcCOM.IsConnected((RMCLinkCOM.PingType)ping, out connected);
 			if(FAILED(hr))
 				hr.ThrowException();
 
@@ -322,7 +322,7 @@ namespace RMCLinkNET {
 
 			object result;
 			// The link is asked for exactly count values, and the copy below depends on that.
-			HRESULT hr = (HRESULT)rmcCOM.ReadLFile(file, element, count, out result);
+			HRESULT hr = rmcCOM.ReadLFile(file, element, count, out result);
 			if (FAILED(hr))
 				HandleRWFailure(hr);
 
@@ -359,7 +359,7 @@ namespace RMCLinkNET {
 			ValidateRWParams(file, element, data.Length, offset, count);
 
 			object result;
-			HRESULT hr = (HRESULT)rmcCOM.ReadFFile(file, element, count, out result);
+			HRESULT hr = rmcCOM.ReadFFile(file, element, count, out result);
 			if (FAILED(hr))
 				HandleRWFailure(hr);
 
@@ -474,7 +474,7 @@ namespace RMCLinkNET {
 			}
 
 			// Here count always equals marshalledData.Length.
-			HRESULT hr = (HRESULT)rmcCOM.WriteLFile(file, element, count, marshalledData);
+			HRESULT hr = rmcCOM.WriteLFile(file, element, count, marshalledData);
 			if (FAILED(hr))
 				HandleRWFailure(hr);
 		}
@@ -516,7 +516,7 @@ namespace RMCLinkNET {
 				marshalledData = data;
 			}
 
-			HRESULT hr = (HRESULT)rmcCOM.WriteFFile(file, element, count, marshalledData);
+			HRESULT hr = rmcCOM.WriteFFile(file, element, count, marshalledData);
 			if (FAILED(hr))
 				HandleRWFailure(hr);
 		}
@@ -535,7 +535,7 @@ namespace RMCLinkNET {
 
 			// Failures are not mapped here. They go straight to Marshal, so RMCLink codes arrive
 			// as COMException.
-			HRESULT hr = (HRESULT)rmcCOM.CancelRequest();
+			HRESULT hr = rmcCOM.CancelRequest();
 			if (FAILED(hr)) {
 				hr.ThrowException();
 			}
@@ -588,7 +588,7 @@ namespace RMCLinkNET {
 
 			object image;
 			// flags are passed through unchecked; the link interprets them.
-			HRESULT hr = (HRESULT)rmcCOM.ReadImage(flags, out image);
+			HRESULT hr = rmcCOM.ReadImage(flags, out image);
 			if (FAILED(hr))
 				HandleRWFailure(hr);
 
@@ -620,7 +620,7 @@ namespace RMCLinkNET {
 				throw new ArgumentOutOfRangeException("fileName", "The file name cannot be blank.");
 
 			object image;
-			HRESULT hr = (HRESULT)rmcCOM.ReadImage(flags, out image);
+			HRESULT hr = rmcCOM.ReadImage(flags, out image);
 			// The image is read before the file is created, so a failed read never creates or
 			// truncates the target file.
 			if (SUCCEEDED(hr)) {
@@ -662,7 +662,7 @@ namespace RMCLinkNET {
 
 			// Only null is rejected here. Length and content are left to the link, which reports a
 			// bad image through HandleRWFailure.
-			HRESULT hr = (HRESULT)rmcCOM.WriteImage(flags, data);
+			HRESULT hr = rmcCOM.WriteImage(flags, data);
 			if (FAILED(hr))
 				HandleRWFailure(hr);
 		}
@@ -707,7 +707,7 @@ namespace RMCLinkNET {
 
 					// The file stays open during the COM write, because the using blocks close it
 					// only after this call returns or throws.
-					HRESULT hr = (HRESULT)rmcCOM.WriteImage(flags, image);
+					HRESULT hr = rmcCOM.WriteImage(flags, image);
 					if (FAILED(hr))
 						HandleRWFailure(hr);
 				}
